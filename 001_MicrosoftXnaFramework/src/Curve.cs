@@ -12,6 +12,28 @@ namespace Microsoft.Xna.Framework
 	[Serializable]
 	public partial class Curve
 	{
+		#region Private Fields
+
+		private CurveKeyCollection curveKeys;
+
+		private CurveLoopType preLoop;
+
+		private CurveLoopType postLoop;
+
+		#endregion
+
+		#region Public Constructors
+
+		/// <summary>
+		/// Creates an empty curve, Constant before and after its keys.
+		/// </summary>
+		public Curve()
+		{
+			curveKeys = new CurveKeyCollection();
+		}
+
+		#endregion
+
 		#region Public Properties
 
 		/// <summary>
@@ -230,6 +252,23 @@ namespace Microsoft.Xna.Framework
 			}
 
 			return 0f;
+		}
+
+		#endregion
+
+		#region Private Methods
+
+		/// <summary>
+		/// A curve is constant when it has keys and each of them holds the first key's value with
+		/// flat tangents.
+		/// </summary>
+		private void UpdateIsConstant()
+		{
+			IsConstant = curveKeys.Count > 0;
+			foreach (CurveKey key in curveKeys)
+			{
+				IsConstant &= key.Value == curveKeys[0].Value && key.TangentIn == 0f && key.TangentOut == 0f;
+			}
 		}
 
 		#endregion

@@ -59,6 +59,22 @@ namespace Microsoft.Xna.Framework
 
         #endregion
 
+        #region Public Constructors
+
+		/// <summary>
+		/// Creates a key at a position, with its value, tangents and continuity.
+		/// </summary>
+		public CurveKey(float position, float value, float tangentIn, float tangentOut, CurveContinuity continuity)
+		{
+			Position = position;
+			Value = value;
+			TangentIn = tangentIn;
+			TangentOut = tangentOut;
+			Continuity = continuity;
+		}
+
+        #endregion
+
         #region Public Methods
         
 		/// <summary>

@@ -8,6 +8,12 @@ namespace Microsoft.Xna.Framework
 	/// </summary>
 	public partial class CurveKeyCollection : ICollection<CurveKey>
 	{
+		#region Private Fields
+
+		private List<CurveKey> innerlist = new List<CurveKey>();
+
+		#endregion
+
 		#region Public Properties
 
 		public int Count

@@ -8,6 +8,25 @@ namespace Microsoft.Xna.Framework
 	/// </summary>
 	public partial class DrawableGameComponent : GameComponent, IDrawable
 	{
+		#region Private Fields
+
+		private Game game;
+
+		private GraphicsDevice device;
+
+		private DrawableState drawable = new DrawableState();
+
+		#endregion
+
+		#region Public Constructors
+
+		public DrawableGameComponent(Game game) : base(game)
+		{
+			this.game = game;
+		}
+
+		#endregion
+
 		#region Public Properties
 
 		/// <summary>
@@ -180,6 +199,40 @@ namespace Microsoft.Xna.Framework
 		protected virtual void OnDrawOrderChanged(object sender, EventArgs args)
 		{
 			drawable.OnDrawOrderChanged(sender, args);
+		}
+
+		#endregion
+
+		#region Private Classes
+
+		/// <summary>
+		/// Holds DrawOrder and Visible with their handlers, and raises them.
+		/// </summary>
+		private class DrawableState
+		{
+			public int DrawOrder;
+
+			public bool Visible = true;
+
+			public event EventHandler<EventArgs> DrawOrderChanged;
+
+			public event EventHandler<EventArgs> VisibleChanged;
+
+			public void OnDrawOrderChanged(object sender, EventArgs args)
+			{
+				if (DrawOrderChanged != null)
+				{
+					DrawOrderChanged(sender, args);
+				}
+			}
+
+			public void OnVisibleChanged(object sender, EventArgs args)
+			{
+				if (VisibleChanged != null)
+				{
+					VisibleChanged(sender, args);
+				}
+			}
 		}
 
 		#endregion

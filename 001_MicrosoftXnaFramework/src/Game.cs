@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 
 using Microsoft.Xna.Framework.Content;
 using Microsoft.Xna.Framework.Graphics;
@@ -10,6 +11,45 @@ namespace Microsoft.Xna.Framework
 {
 	public class Game : IDisposable
 	{
+		#region Private Fields
+
+		private Stopwatch clock = Stopwatch.StartNew();
+
+		private TimeSpan previousTime;
+
+		private TimeSpan accumulatedTime;
+
+		private TimeSpan totalGameTime;
+
+		private bool suppressDraw;
+
+		#endregion
+
+		#region Public Constructors
+
+		/// <summary>
+		/// Starts SDL's video and opens the window; the game starts active, since a desktop with
+		/// no window manager never reports focus.
+		/// </summary>
+		public Game()
+		{
+			SDL.SDL_Init(SDL.SDL_INIT_VIDEO);
+			Services = new GameServiceContainer();
+			Components = new GameComponentCollection();
+			Content = new ContentManager(Services);
+			Window = new GameWindow(
+				GraphicsDeviceManager.DefaultBackBufferWidth,
+				GraphicsDeviceManager.DefaultBackBufferHeight
+			);
+			LaunchParameters = new LaunchParameters();
+			TargetElapsedTime = TimeSpan.FromTicks(166667);
+			InactiveSleepTime = TimeSpan.FromMilliseconds(20);
+			IsFixedTimeStep = true;
+			IsActive = true;
+		}
+
+		#endregion
+
 		#region Public Properties
 
 		public GameComponentCollection Components
@@ -140,6 +180,8 @@ namespace Microsoft.Xna.Framework
 		/// </summary>
 		public void ResetElapsedTime()
 		{
+			previousTime = clock.Elapsed;
+			accumulatedTime = TimeSpan.Zero;
 		}
 
         /// <summary>
@@ -150,6 +192,7 @@ namespace Microsoft.Xna.Framework
 		/// </summary>
 		public void SuppressDraw()
         {
+			suppressDraw = true;
         }
 
 		/// <summary>
@@ -158,6 +201,40 @@ namespace Microsoft.Xna.Framework
 		/// </summary>
 		public void RunOneFrame()
 		{
+			TimeSpan now = clock.Elapsed;
+			// Time lost in a long stall, past half a second, is dropped rather than caught up.
+			accumulatedTime += TimeSpan.FromTicks(Math.Min((now - previousTime).Ticks, TimeSpan.TicksPerSecond / 2));
+			previousTime = now;
+			GameTime gameTime = null;
+			if (!IsFixedTimeStep)
+			{
+				totalGameTime += accumulatedTime;
+				gameTime = new GameTime(totalGameTime, accumulatedTime, false);
+				accumulatedTime = TimeSpan.Zero;
+				Update(gameTime);
+			}
+			// A fixed step runs one Update of TargetElapsedTime for each step that has passed,
+			// running slowly when more than one is due.
+			for (int steps = 0; IsFixedTimeStep && accumulatedTime >= TargetElapsedTime; steps += 1)
+			{
+				accumulatedTime -= TargetElapsedTime;
+				totalGameTime += TargetElapsedTime;
+				gameTime = new GameTime(totalGameTime, TargetElapsedTime, steps > 0 || accumulatedTime >= TargetElapsedTime);
+				Update(gameTime);
+			}
+			if (gameTime == null)
+			{
+				return;
+			}
+			if (suppressDraw)
+			{
+				suppressDraw = false;
+			}
+			else if (BeginDraw())
+			{
+				Draw(gameTime);
+				EndDraw();
+			}
 		}
 
 		/// <summary>
@@ -166,28 +243,63 @@ namespace Microsoft.Xna.Framework
 		/// </summary>
 		public void Run()
 		{
+			((IGraphicsDeviceManager) Services.GetService(typeof(IGraphicsDeviceManager))).CreateDevice();
+			GraphicsDevice = ((IGraphicsDeviceService) Services.GetService(typeof(IGraphicsDeviceService))).GraphicsDevice;
+			Initialize();
+			LoadContent();
+			BeginRun();
+			ResetElapsedTime();
+
 			/* This is just the loop, where XNA usually sits
 			 * and waits in a Windows message loop. The loop
 			 * ends when the game calls SDL_QUIT for us. */
 			SDL.SDL_Event evt;
+			int polled;
 			// SDL_PollEvent returns 1 or 0, so this condition never fails. The loop ends only
 			// through the break below.
-			while (SDL.SDL_PollEvent(out evt) >= 0)
+			while ((polled = SDL.SDL_PollEvent(out evt)) >= 0)
 			{
 				// When the queue is empty the loop spins, and Sleep(0) gives up the rest of the
 				// time slice to any other ready thread.
 				System.Threading.Thread.Sleep(0);
+				// An empty queue leaves evt as it was, so it is not handled again: a frame runs.
+				if (polled == 0)
+				{
+					Tick();
+					continue;
+				}
 				if (evt.type == SDL.SDL_EventType.SDL_QUIT)
 				{
 					// This is so the game can do cleanup and maybe save some data
 					OnExiting(null, null);
 					break;
 				}
+				if (evt.type == SDL.SDL_EventType.SDL_WINDOWEVENT)
+				{
+					HandleWindowEvent(evt.window);
+				}
+				else if (Mouse.HandleEvent(evt))
+				{
+					// A frame runs after each button change, so that Update sees a quick click's
+					// press and its release apart.
+					Tick();
+				}
 			}
+			EndRun();
+			UnloadContent();
 		}
 
+		/// <summary>
+		/// With a fixed step this waits until the next step is due, then runs a frame.
+		/// </summary>
 		public void Tick()
 		{
+			TimeSpan wait = TargetElapsedTime - accumulatedTime - (clock.Elapsed - previousTime);
+			if (IsFixedTimeStep && wait > TimeSpan.Zero)
+			{
+				System.Threading.Thread.Sleep(wait);
+			}
+			RunOneFrame();
 		}
 		
 		#endregion
@@ -196,11 +308,12 @@ namespace Microsoft.Xna.Framework
 
 		protected virtual bool BeginDraw()
 		{
-			return true;
+			return ((IGraphicsDeviceManager) Services.GetService(typeof(IGraphicsDeviceManager))).BeginDraw();
 		}
 
 		protected virtual void EndDraw()
 		{
+			((IGraphicsDeviceManager) Services.GetService(typeof(IGraphicsDeviceManager))).EndDraw();
 		}
 
 		protected virtual void BeginRun()
@@ -242,6 +355,14 @@ namespace Microsoft.Xna.Framework
 		/// <param name="gameTime">Provides a snapshot of timing values.</param>
 		protected virtual void Draw(GameTime gameTime)
 		{
+			for (int i = 0; i < Components.Count; i += 1)
+			{
+				IDrawable drawable = Components[i] as IDrawable;
+				if (drawable != null && drawable.Visible)
+				{
+					drawable.Draw(gameTime);
+				}
+			}
 		}
 
 		/// <summary>
@@ -250,6 +371,14 @@ namespace Microsoft.Xna.Framework
 		/// <param name="gameTime">Provides a snapshot of timing values.</param>
 		protected virtual void Update(GameTime gameTime)
 		{
+			for (int i = 0; i < Components.Count; i += 1)
+			{
+				GameComponent component = Components[i] as GameComponent;
+				if (component != null && component.Enabled)
+				{
+					component.Update(gameTime);
+				}
+			}
 		}
 		#endregion
 
@@ -284,6 +413,32 @@ namespace Microsoft.Xna.Framework
 		protected virtual bool ShowMissingRequirementMessage(Exception exception)
 		{
 			return false;
+		}
+
+		#endregion
+
+		#region Private Methods
+
+		/// <summary>
+		/// A size change reaches the window's ClientSizeChanged; focus sets IsActive and raises
+		/// Activated or Deactivated when it changes.
+		/// </summary>
+		private void HandleWindowEvent(SDL.SDL_WindowEvent window)
+		{
+			if (window.windowEvent == SDL.SDL_WindowEventID.SDL_WINDOWEVENT_SIZE_CHANGED)
+			{
+				Window.OnSizeChanged();
+			}
+			else if (window.windowEvent == SDL.SDL_WindowEventID.SDL_WINDOWEVENT_FOCUS_GAINED && !IsActive)
+			{
+				IsActive = true;
+				OnActivated(this, EventArgs.Empty);
+			}
+			else if (window.windowEvent == SDL.SDL_WindowEventID.SDL_WINDOWEVENT_FOCUS_LOST && IsActive)
+			{
+				IsActive = false;
+				OnDeactivated(this, EventArgs.Empty);
+			}
 		}
 
 		#endregion

@@ -55,5 +55,25 @@ namespace Microsoft.Xna.Framework
 		}
 
 		#endregion
+
+		#region Private Methods
+
+		private void OnComponentAdded(IGameComponent item)
+		{
+			if (ComponentAdded != null)
+			{
+				ComponentAdded(this, new GameComponentCollectionEventArgs(item));
+			}
+		}
+
+		private void OnComponentRemoved(IGameComponent item)
+		{
+			if (ComponentRemoved != null)
+			{
+				ComponentRemoved(this, new GameComponentCollectionEventArgs(item));
+			}
+		}
+
+		#endregion
 	}
 }

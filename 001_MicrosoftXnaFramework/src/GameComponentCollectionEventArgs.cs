@@ -7,6 +7,11 @@ namespace Microsoft.Xna.Framework
 	/// </summary>
 	public class GameComponentCollectionEventArgs : EventArgs
 	{
+		public GameComponentCollectionEventArgs(IGameComponent gameComponent)
+		{
+			GameComponent = gameComponent;
+		}
+
 		/// <summary>
 		/// Gets the GameComponent associated with the event.
 		/// </summary>

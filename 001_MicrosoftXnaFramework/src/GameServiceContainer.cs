@@ -1,9 +1,16 @@
 using System;
+using System.Collections.Generic;
 
 namespace Microsoft.Xna.Framework
 {
 	public partial class GameServiceContainer : IServiceProvider
 	{
+		#region Private Fields
+
+		private Dictionary<Type, object> services = new Dictionary<Type, object>();
+
+		#endregion
+
 		#region Public Methods
 
 		public void AddService(Type type, object provider)

@@ -7,6 +7,13 @@ namespace Microsoft.Xna.Framework
 	/// </summary>
 	public class GameTime
 	{
+		public GameTime(TimeSpan totalGameTime, TimeSpan elapsedGameTime, bool isRunningSlowly)
+		{
+			TotalGameTime = totalGameTime;
+			ElapsedGameTime = elapsedGameTime;
+			IsRunningSlowly = isRunningSlowly;
+		}
+
 		public TimeSpan TotalGameTime
 		{
 			get;

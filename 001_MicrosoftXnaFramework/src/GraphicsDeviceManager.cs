@@ -23,6 +23,41 @@ namespace Microsoft.Xna.Framework
 
 		#endregion
 
+		#region Private Fields
+
+		private Game game;
+
+		private GraphicsDevice device;
+
+		#endregion
+
+		#region Public Constructors
+
+		static GraphicsDeviceManager()
+		{
+			DefaultBackBufferWidth = 800;
+			DefaultBackBufferHeight = 480;
+		}
+
+		/// <summary>
+		/// Registers itself in game.Services as IGraphicsDeviceService and IGraphicsDeviceManager
+		/// and follows the window's size.
+		/// </summary>
+		public GraphicsDeviceManager(Game game)
+		{
+			this.game = game;
+			PreferredBackBufferWidth = DefaultBackBufferWidth;
+			PreferredBackBufferHeight = DefaultBackBufferHeight;
+			PreferredDepthStencilFormat = DepthFormat.Depth24;
+			SynchronizeWithVerticalRetrace = true;
+			game.Services.AddService(typeof(IGraphicsDeviceService), this);
+			game.Services.AddService(typeof(IGraphicsDeviceManager), this);
+			game.Window.ClientSizeChanged += ClientSizeChanged;
+			game.Window.OrientationChanged += OrientationChanged;
+		}
+
+		#endregion
+
 		#region Public Properties
 
 		/// <summary>
@@ -243,6 +278,16 @@ namespace Microsoft.Xna.Framework
 		/// <remarks>Any code altering a property of the GraphicsDeviceManager should call ApplyChanges to guarantee settings are applied.</remarks>
 		public void ApplyChanges()
 		{
+			if (device == null)
+			{
+				((IGraphicsDeviceManager) this).CreateDevice();
+				return;
+			}
+			OnDeviceResetting(this, EventArgs.Empty);
+			PresentationParameters presentationParameters = PreferredPresentationParameters();
+			ApplyToWindow(presentationParameters);
+			device.Reset(presentationParameters);
+			OnDeviceReset(this, EventArgs.Empty);
 		}
 
 		/// <summary>
@@ -260,8 +305,19 @@ namespace Microsoft.Xna.Framework
 
 		#region IGraphicsDeviceManager Methods
 
+		/// <summary>
+		/// PreparingDeviceSettings handlers may change the settings the device is then made from.
+		/// </summary>
 		void IGraphicsDeviceManager.CreateDevice()
 		{
+			GraphicsDeviceInformation information = new GraphicsDeviceInformation();
+			information.Adapter = GraphicsAdapter.DefaultAdapter;
+			information.GraphicsProfile = GraphicsProfile;
+			information.PresentationParameters = PreferredPresentationParameters();
+			OnPreparingDeviceSettings(this, new PreparingDeviceSettingsEventArgs(information));
+			ApplyToWindow(information.PresentationParameters);
+			device = new GraphicsDevice(information.Adapter, information.GraphicsProfile, information.PresentationParameters);
+			OnDeviceCreated(this, EventArgs.Empty);
 		}
 
 		bool IGraphicsDeviceManager.BeginDraw()
@@ -280,6 +336,62 @@ namespace Microsoft.Xna.Framework
 		}
 
 		void IGraphicsDeviceManager.EndDraw()
+		{
+			device.Present();
+		}
+
+		#endregion
+
+		#region Private Methods
+
+		private PresentationParameters PreferredPresentationParameters()
+		{
+			PresentationParameters presentationParameters = new PresentationParameters();
+			presentationParameters.BackBufferWidth = PreferredBackBufferWidth;
+			presentationParameters.BackBufferHeight = PreferredBackBufferHeight;
+			presentationParameters.BackBufferFormat = PreferredBackBufferFormat;
+			presentationParameters.DepthStencilFormat = PreferredDepthStencilFormat;
+			presentationParameters.IsFullScreen = IsFullScreen;
+			presentationParameters.MultiSampleCount = PreferMultiSampling ? 4 : 0;
+			presentationParameters.PresentationInterval = SynchronizeWithVerticalRetrace ? PresentInterval.One : PresentInterval.Immediate;
+			presentationParameters.DeviceWindowHandle = game.Window.Handle;
+			return presentationParameters;
+		}
+
+		/// <summary>
+		/// Full screen covers the desktop; a window takes the back buffer's size.
+		/// </summary>
+		private void ApplyToWindow(PresentationParameters presentationParameters)
+		{
+			SDL.SDL_SetWindowFullscreen(
+				presentationParameters.DeviceWindowHandle,
+				presentationParameters.IsFullScreen ? SDL.SDL_WINDOW_FULLSCREEN_DESKTOP : 0
+			);
+			if (!presentationParameters.IsFullScreen)
+			{
+				SDL.SDL_SetWindowSize(
+					presentationParameters.DeviceWindowHandle,
+					presentationParameters.BackBufferWidth,
+					presentationParameters.BackBufferHeight
+				);
+			}
+		}
+
+		/// <summary>
+		/// The back buffer and the viewport take the window's new size.
+		/// </summary>
+		private void ClientSizeChanged(object sender, EventArgs args)
+		{
+			Rectangle bounds = game.Window.ClientBounds;
+			PreferredBackBufferWidth = bounds.Width;
+			PreferredBackBufferHeight = bounds.Height;
+			if (device != null)
+			{
+				ApplyChanges();
+			}
+		}
+
+		private void OrientationChanged(object sender, EventArgs args)
 		{
 		}
 

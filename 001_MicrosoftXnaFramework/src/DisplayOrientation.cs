@@ -1,0 +1,10 @@
+namespace Microsoft.Xna.Framework
+{
+	public enum DisplayOrientation
+	{
+		Default,
+		LandscapeLeft,
+		LandscapeRight,
+		Portrait
+	}
+}

@@ -1,0 +1,7 @@
+namespace Microsoft.Xna.Framework
+{
+	public interface IGameComponent
+	{
+		void Initialize();
+	}
+}

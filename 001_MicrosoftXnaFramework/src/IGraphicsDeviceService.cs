@@ -1,0 +1,12 @@
+using Microsoft.Xna.Framework.Graphics;
+
+namespace Microsoft.Xna.Framework
+{
+	public interface IGraphicsDeviceService
+	{
+		GraphicsDevice GraphicsDevice
+		{
+			get;
+		}
+	}
+}
