@@ -294,8 +294,9 @@ namespace Microsoft.Xna.Framework
 		/// </summary>
 		public void Tick()
 		{
-			TimeSpan wait = TargetElapsedTime - accumulatedTime - (clock.Elapsed - previousTime);
-			if (IsFixedTimeStep && wait > TimeSpan.Zero)
+			TimeSpan wait;
+			// Sleep drops parts of a millisecond, so the wait is measured again after it.
+			while (IsFixedTimeStep && (wait = TargetElapsedTime - accumulatedTime - (clock.Elapsed - previousTime)) > TimeSpan.Zero)
 			{
 				System.Threading.Thread.Sleep(wait);
 			}

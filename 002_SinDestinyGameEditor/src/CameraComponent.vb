@@ -136,14 +136,16 @@ Public Class CameraComponent
 
     ''' <summary>
     ''' The mouse's move since the last frame turns the camera (with ClickAndDragMouseRotation,
-    ''' only while the left button is held); the wheel's change zooms, wheel up closer.
+    ''' only while the left button stays held, so a move that ends in a press is no drag): the
+    ''' scene turns the way the mouse moves. The wheel's change zooms, wheel up closer.
     ''' </summary>
     Public Overrides Sub Update(ByVal gameTime As GameTime)
         Dim current = Mouse.GetState()
         Dim dx = current.X - m_previousMouse.X
         Dim dy = current.Y - m_previousMouse.Y
-        If (dx <> 0 OrElse dy <> 0) AndAlso (Not ClickAndDragMouseRotation OrElse current.LeftButton = ButtonState.Pressed) Then
-            Rotate(dx * MouseRotationSpeed, dy * MouseRotationSpeed, 0)
+        Dim dragging = current.LeftButton = ButtonState.Pressed AndAlso m_previousMouse.LeftButton = ButtonState.Pressed
+        If (dx <> 0 OrElse dy <> 0) AndAlso (Not ClickAndDragMouseRotation OrElse dragging) Then
+            Rotate(-dx * MouseRotationSpeed, -dy * MouseRotationSpeed, 0)
         End If
         Dim notches = (current.ScrollWheelValue - m_previousMouse.ScrollWheelValue) / 120.0F
         If notches <> 0 Then

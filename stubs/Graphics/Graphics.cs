@@ -4,6 +4,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Runtime.InteropServices;
 using System.Text.RegularExpressions;
 
 using SDL2;
@@ -110,16 +111,11 @@ namespace Microsoft.Xna.Framework.Graphics
 			int top = Math.Max(0, Viewport.Y);
 			int right = Math.Min(target.Width, Viewport.X + Viewport.Width);
 			int bottom = Math.Min(target.Height, Viewport.Y + Viewport.Height);
-			for (int y = top; y < bottom; y += 1)
+			Span<uint> pixels = MemoryMarshal.Cast<byte, uint>(target.Pixels.AsSpan());
+			uint packed = (uint) (color.R | color.G << 8 | color.B << 16 | color.A << 24);
+			for (int y = top; y < bottom && left < right; y += 1)
 			{
-				for (int x = left; x < right; x += 1)
-				{
-					int i = (y * target.Width + x) * 4;
-					target.Pixels[i] = color.R;
-					target.Pixels[i + 1] = color.G;
-					target.Pixels[i + 2] = color.B;
-					target.Pixels[i + 3] = color.A;
-				}
+				pixels.Slice(y * target.Width + left, right - left).Fill(packed);
 			}
 		}
 
