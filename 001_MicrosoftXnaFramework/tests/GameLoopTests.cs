@@ -56,11 +56,14 @@ namespace MicrosoftXnaFramework.Tests
 			TestGame game = null;
 			game = new TestGame(frame => { if (frame == 3) game.Exit(); });
 			game.IsFixedTimeStep = false;
+			Probe hidden = new Probe(game) { Enabled = false, Visible = false };
+			game.Components.Add(hidden);
 			bool exiting = false;
 			game.Exiting += (sender, args) => exiting = true;
 			game.Run();
 			Assert.True(exiting);
 			Assert.Equal(new[] { 1, 1, 1, 3, 3 }, new[] { game.Initializes, game.Loads, game.Probe.Loads, game.Probe.Updates, game.Probe.Draws });
+			Assert.Equal(new[] { 1, 0, 0 }, new[] { hidden.Loads, hidden.Updates, hidden.Draws });
 			Assert.Same(game.Graphics.GraphicsDevice, game.GraphicsDevice);
 		}
 
