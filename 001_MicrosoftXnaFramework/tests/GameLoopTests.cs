@@ -158,16 +158,16 @@ namespace MicrosoftXnaFramework.Tests
 		}
 
 		[Fact]
-		public void PushedMouseEventsShowInTheMouseState()
+		public void PushedMouseEventsShowInTheMouseStateAndEachButtonChangeReachesAnUpdate()
 		{
 			TestGame game = null;
-			MouseState seen = new MouseState();
-			int wheel = 0;
+			List<MouseState> seen = new List<MouseState>();
+			int wheel = Mouse.GetState().ScrollWheelValue;
 			game = new TestGame(frame =>
 			{
+				seen.Add(Mouse.GetState());
 				if (frame == 1)
 				{
-					wheel = Mouse.GetState().ScrollWheelValue;
 					SDL.SDL_Event evt = new SDL.SDL_Event();
 					evt.type = SDL.SDL_EventType.SDL_MOUSEWHEEL;
 					evt.wheel.y = 1;
@@ -178,16 +178,19 @@ namespace MicrosoftXnaFramework.Tests
 					evt.button.x = 10;
 					evt.button.y = 20;
 					SDL.SDL_PushEvent(ref evt);
+					// A quick click: the release is queued with the press.
+					evt.type = SDL.SDL_EventType.SDL_MOUSEBUTTONUP;
+					SDL.SDL_PushEvent(ref evt);
 				}
-				if (frame == 2)
+				if (frame == 4)
 				{
-					seen = Mouse.GetState();
 					game.Exit();
 				}
 			});
 			game.Run();
-			Assert.Equal(ButtonState.Pressed, seen.LeftButton);
-			Assert.Equal(new[] { 10, 20, wheel + 120 }, new[] { seen.X, seen.Y, seen.ScrollWheelValue });
+			Assert.Equal(ButtonState.Pressed, seen[1].LeftButton);
+			Assert.Equal(new[] { 10, 20, wheel + 120 }, new[] { seen[1].X, seen[1].Y, seen[1].ScrollWheelValue });
+			Assert.Equal(ButtonState.Released, seen[2].LeftButton);
 		}
 	}
 }
