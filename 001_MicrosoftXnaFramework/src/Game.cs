@@ -243,7 +243,7 @@ namespace Microsoft.Xna.Framework
 		/// </summary>
 		public void Run()
 		{
-			((IGraphicsDeviceManager) Services.GetService(typeof(IGraphicsDeviceManager))).CreateDevice();
+			DeviceManager.CreateDevice();
 			GraphicsDevice = ((IGraphicsDeviceService) Services.GetService(typeof(IGraphicsDeviceService))).GraphicsDevice;
 			Initialize();
 			LoadContent();
@@ -309,12 +309,12 @@ namespace Microsoft.Xna.Framework
 
 		protected virtual bool BeginDraw()
 		{
-			return ((IGraphicsDeviceManager) Services.GetService(typeof(IGraphicsDeviceManager))).BeginDraw();
+			return DeviceManager.BeginDraw();
 		}
 
 		protected virtual void EndDraw()
 		{
-			((IGraphicsDeviceManager) Services.GetService(typeof(IGraphicsDeviceManager))).EndDraw();
+			DeviceManager.EndDraw();
 		}
 
 		protected virtual void BeginRun()
@@ -419,6 +419,17 @@ namespace Microsoft.Xna.Framework
 		#endregion
 
 		#region Private Methods
+
+		/// <summary>
+		/// The device manager registered in Services, as GraphicsDeviceManager's constructor does.
+		/// </summary>
+		private IGraphicsDeviceManager DeviceManager
+		{
+			get
+			{
+				return (IGraphicsDeviceManager) Services.GetService(typeof(IGraphicsDeviceManager));
+			}
+		}
 
 		/// <summary>
 		/// A size change reaches the window's ClientSizeChanged; focus sets IsActive and raises
