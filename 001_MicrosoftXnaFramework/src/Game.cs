@@ -202,8 +202,7 @@ namespace Microsoft.Xna.Framework
 		public void RunOneFrame()
 		{
 			TimeSpan now = clock.Elapsed;
-			// Time lost in a long stall, past half a second, is dropped rather than caught up.
-			accumulatedTime += TimeSpan.FromTicks(Math.Min((now - previousTime).Ticks, TimeSpan.TicksPerSecond / 2));
+			accumulatedTime += now - previousTime;
 			previousTime = now;
 			GameTime gameTime = null;
 			if (!IsFixedTimeStep)

@@ -9,12 +9,6 @@ namespace Microsoft.Xna.Framework
 	{
 		#region Public Properties
 
-		public Game Game
-		{
-			get;
-			private set;
-		}
-
 		public bool Enabled
 		{
 			get;
@@ -27,7 +21,6 @@ namespace Microsoft.Xna.Framework
 
 		public GameComponent(Game game)
 		{
-			Game = game;
 			Enabled = true;
 		}
 

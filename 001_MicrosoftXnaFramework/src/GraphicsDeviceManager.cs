@@ -278,11 +278,6 @@ namespace Microsoft.Xna.Framework
 		/// <remarks>Any code altering a property of the GraphicsDeviceManager should call ApplyChanges to guarantee settings are applied.</remarks>
 		public void ApplyChanges()
 		{
-			if (device == null)
-			{
-				((IGraphicsDeviceManager) this).CreateDevice();
-				return;
-			}
 			OnDeviceResetting(this, EventArgs.Empty);
 			PresentationParameters presentationParameters = PreferredPresentationParameters();
 			ApplyToWindow(presentationParameters);

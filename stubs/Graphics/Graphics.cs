@@ -155,12 +155,6 @@ namespace Microsoft.Xna.Framework.Graphics
 	{
 		#region Public Properties
 
-		public GraphicsDevice GraphicsDevice
-		{
-			get;
-			private set;
-		}
-
 		public int Width
 		{
 			get;
@@ -185,7 +179,6 @@ namespace Microsoft.Xna.Framework.Graphics
 
 		public Texture2D(GraphicsDevice graphicsDevice, int width, int height)
 		{
-			GraphicsDevice = graphicsDevice;
 			Width = width;
 			Height = height;
 			Pixels = new byte[width * height * 4];
@@ -232,12 +225,6 @@ namespace Microsoft.Xna.Framework.Graphics
 	/// </summary>
 	public class Effect
 	{
-		public GraphicsDevice GraphicsDevice
-		{
-			get;
-			private set;
-		}
-
 		public EffectParameterCollection Parameters
 		{
 			get;
@@ -250,7 +237,6 @@ namespace Microsoft.Xna.Framework.Graphics
 		/// </summary>
 		public Effect(GraphicsDevice graphicsDevice, string source)
 		{
-			GraphicsDevice = graphicsDevice;
 			Parameters = new EffectParameterCollection();
 			foreach (Match match in Regex.Matches(source, @"^\s*(?:float\w*|matrix|texture\w*)\s+(\w+)\s*[;:=]", RegexOptions.Multiline))
 			{
@@ -268,11 +254,11 @@ namespace Microsoft.Xna.Framework.Graphics
 
 	public class EffectParameter
 	{
-		private object value;
-
+		/// <summary>
+		/// Takes a value for the shader; no shader runs, so it is not kept.
+		/// </summary>
 		public void SetValue(Matrix value)
 		{
-			this.value = value;
 		}
 	}
 
@@ -283,7 +269,6 @@ namespace Microsoft.Xna.Framework.Graphics
 	public enum TextureFilter
 	{
 		Linear,
-		Point,
 		Anisotropic
 	}
 

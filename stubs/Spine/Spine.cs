@@ -20,33 +20,17 @@ namespace Spine
 
 	public class AtlasPage
 	{
-		public string Name;
-
 		public object RendererObject;
-
-		public int Width;
-
-		public int Height;
 	}
 
 	public class AtlasRegion
 	{
 		public string Name;
-
-		public AtlasPage Page;
-
-		public int X;
-
-		public int Y;
-
-		public int Width;
-
-		public int Height;
 	}
 
 	/// <summary>
-	/// An atlas text: a page's image name, then its lines "key: values" ("size: w,h"), then each
-	/// region's name with its indented lines ("bounds: x,y,w,h"); a blank line starts a new page.
+	/// An atlas text: a page's image name, then its lines "key: values", then each region's name
+	/// with its indented lines; a blank line starts a new page. Only the names are read.
 	/// </summary>
 	public class Atlas
 	{
@@ -55,7 +39,6 @@ namespace Spine
 		public Atlas(string path, TextureLoader textureLoader)
 		{
 			AtlasPage page = null;
-			AtlasRegion region = null;
 			foreach (string line in File.ReadAllLines(path))
 			{
 				string text = line.Trim();
@@ -63,34 +46,15 @@ namespace Spine
 				if (text.Length == 0)
 				{
 					page = null;
-					region = null;
 				}
 				else if (colon < 0 && page == null)
 				{
-					page = new AtlasPage { Name = text };
+					page = new AtlasPage();
 					textureLoader.Load(page, Path.Combine(Path.GetDirectoryName(path), text));
 				}
 				else if (colon < 0)
 				{
-					region = new AtlasRegion { Name = text, Page = page };
-					regions.Add(region);
-				}
-				else
-				{
-					string key = text.Substring(0, colon).Trim();
-					string[] values = text.Substring(colon + 1).Split(',');
-					if (region == null && key == "size")
-					{
-						page.Width = int.Parse(values[0]);
-						page.Height = int.Parse(values[1]);
-					}
-					else if (region != null && key == "bounds")
-					{
-						region.X = int.Parse(values[0]);
-						region.Y = int.Parse(values[1]);
-						region.Width = int.Parse(values[2]);
-						region.Height = int.Parse(values[3]);
-					}
+					regions.Add(new AtlasRegion { Name = text });
 				}
 			}
 		}
@@ -120,10 +84,7 @@ namespace Spine
 		{
 			using (Stream stream = File.OpenRead(path))
 			{
-				Texture2D texture = Texture2D.FromStream(device, stream);
-				page.RendererObject = texture;
-				page.Width = texture.Width;
-				page.Height = texture.Height;
+				page.RendererObject = Texture2D.FromStream(device, stream);
 			}
 		}
 	}
@@ -151,10 +112,6 @@ namespace Spine
 	/// </summary>
 	public class RegionAttachment
 	{
-		public string Name;
-
-		public AtlasRegion Region;
-
 		public float X;
 
 		public float Y;
@@ -276,8 +233,6 @@ namespace Spine
 			}
 			return new RegionAttachment
 			{
-				Name = name,
-				Region = region,
 				X = GetFloat(map, "x", 0f) * Scale,
 				Y = GetFloat(map, "y", 0f) * Scale,
 				Rotation = GetFloat(map, "rotation", 0f),

@@ -30,14 +30,10 @@ namespace Microsoft.Xna.Framework.Content
 
 		/// <summary>
 		/// An Effect is read from its source file, RootDirectory/assetName.fx, on the device of
-		/// the IGraphicsDeviceService; other asset types are not supported.
+		/// the IGraphicsDeviceService.
 		/// </summary>
 		public T Load<T>(string assetName)
 		{
-			if (typeof(T) != typeof(Effect))
-			{
-				throw new NotSupportedException(typeof(T).Name);
-			}
 			IGraphicsDeviceService service = (IGraphicsDeviceService) ServiceProvider.GetService(typeof(IGraphicsDeviceService));
 			string source = File.ReadAllText(Path.Combine(RootDirectory, assetName + ".fx"));
 			return (T) (object) new Effect(service.GraphicsDevice, source);
