@@ -40,16 +40,11 @@ namespace MicrosoftXnaFramework.Tests
 		[InlineData(CurveLoopType.Constant, 7f, 8f)]
 		[InlineData(CurveLoopType.Cycle, 7f, 6f)]
 		[InlineData(CurveLoopType.Oscillate, 7f, 2f)]
+		[InlineData(CurveLoopType.Linear, -1f, -2.5f)]
 		[InlineData(CurveLoopType.Linear, 8f, 16f)]
 		public void EvaluateOutsideTheSpanFollowsTheLoopType(CurveLoopType loop, float position, float expected)
 		{
 			Assert.Equal(expected, Line(loop, loop).Evaluate(position), 4);
-		}
-
-		[Fact]
-		public void LinearPreLoopExtendsTheCurveDownward()
-		{
-			Assert.True(Line(CurveLoopType.Linear, CurveLoopType.Constant).Evaluate(-1f) < 0f);
 		}
 
 		[Theory]
