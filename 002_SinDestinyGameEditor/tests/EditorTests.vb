@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Runtime.InteropServices
 Imports Microsoft.Xna.Framework.Graphics
 Imports Xunit
 
@@ -8,7 +9,7 @@ Public Class EditorTests
     ''' Starts Game1 in the test's folder, which holds a copy of Content/, with no export left
     ''' from an earlier run, and runs the step each frame until it exits.
     ''' </summary>
-    Private Shared Function RunEditor(ByVal stepAction As Action(Of Game1, Integer)) As Game1
+    Friend Shared Function RunEditor(ByVal stepAction As Action(Of Game1, Integer)) As Game1
         Directory.SetCurrentDirectory(AppContext.BaseDirectory)
         For Each png In Directory.GetFiles(".", "renderTarget_*.png")
             File.Delete(png)
@@ -37,6 +38,23 @@ Public Class EditorTests
                 If frame = 8 Then game.Exit()
             End Sub)
     End Function
+
+    <Fact>
+    Public Sub StartingOpensAtHalfTheDisplayAndDrawsAFrame()
+        Dim game = RunEditor(Sub(editor, frame) If frame = 4 Then editor.Exit())
+        Dim display = GraphicsAdapter.DefaultAdapter.CurrentDisplayMode
+        Dim parameters = game.GraphicsDevice.PresentationParameters
+        Assert.Equal(display.Width \ 2, parameters.BackBufferWidth)
+        Assert.Equal(display.Height \ 2, parameters.BackBufferHeight)
+        ' OnResize takes the viewport that ApplyChanges gave the window.
+        Assert.Equal(display.Width \ 2, Game1.resolutionIndependence.ScreenWidth)
+        Assert.Equal(display.Height \ 2, Game1.resolutionIndependence.ScreenHeight)
+        ' The window's SDL_Surface (64-bit layout): w at 16, pitch at 24, pixels at 32, as XRGB.
+        Dim surface = SDL2.SDL.SDL_GetWindowSurface(game.Window.Handle)
+        Assert.Equal(parameters.BackBufferWidth, Marshal.ReadInt32(surface, 16))
+        Dim centre = Marshal.ReadInt32(surface, 24) * (parameters.BackBufferHeight \ 2) + parameters.BackBufferWidth * 2
+        Assert.Equal(&H6495ED, Marshal.ReadInt32(Marshal.ReadIntPtr(surface, 32), centre) And &HFFFFFF)
+    End Sub
 
     <Fact>
     Public Sub AClickOverASkeletonExportsThreeHalfSizeImages()
