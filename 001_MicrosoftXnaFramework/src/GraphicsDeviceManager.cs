@@ -380,10 +380,7 @@ namespace Microsoft.Xna.Framework
 			Rectangle bounds = game.Window.ClientBounds;
 			PreferredBackBufferWidth = bounds.Width;
 			PreferredBackBufferHeight = bounds.Height;
-			if (device != null)
-			{
-				ApplyChanges();
-			}
+			ApplyChanges();
 		}
 
 		private void OrientationChanged(object sender, EventArgs args)
