@@ -476,7 +476,10 @@ namespace Microsoft.Xna.Framework
 							(curveKeys[keyIndex].Position - curveKeys[keyIndex - 1].Position);
 						break;
 					case CurveTangent.Smooth:
-						// The last key has no successor, so Smooth uses the two keys before it.
+						// The last key has no successor, so Smooth uses the two keys before it. With
+						// only two keys it takes the plain slope, as the first key does.
+						if (curveKeys.Count == 2)
+							goto case CurveTangent.Linear;
 						float p0 = curveKeys[keyIndex - 2].Position;
 						float p1 = curveKeys[keyIndex - 1].Position;
 						float p2 = curveKeys[keyIndex].Position;
@@ -500,6 +503,8 @@ namespace Microsoft.Xna.Framework
 							(curveKeys[keyIndex].Position - curveKeys[keyIndex - 1].Position);
 						break;
 					case CurveTangent.Smooth:
+						if (curveKeys.Count == 2)
+							goto case CurveTangent.Linear;
 						float p0 = curveKeys[keyIndex - 2].Position;
 						float p1 = curveKeys[keyIndex - 1].Position;
 						float p2 = curveKeys[keyIndex].Position;

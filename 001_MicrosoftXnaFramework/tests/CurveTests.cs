@@ -67,13 +67,16 @@ namespace MicrosoftXnaFramework.Tests
 		}
 
 		[Fact]
-		public void ComputeTangentsOnTwoKeysUsesTheSlopeInside()
+		public void TangentsOnTwoKeysUseTheirSlope()
 		{
 			Curve curve = new Curve();
 			curve.Keys.Add(new CurveKey(0f, 0f, 9f, 9f, CurveContinuity.Smooth));
 			curve.Keys.Add(new CurveKey(2f, 4f, 9f, 9f, CurveContinuity.Smooth));
 			curve.ComputeTangents(CurveTangent.Flat);
 			Assert.Equal(new[] { 0f, 2f, 2f, 0f }, new[] { curve.Keys[0].TangentIn, curve.Keys[0].TangentOut, curve.Keys[1].TangentIn, curve.Keys[1].TangentOut });
+			// Smooth on the last of two keys has no third key to read, so it takes the slope too.
+			curve.ComputeTangent(1, CurveTangent.Smooth);
+			Assert.Equal(new[] { 2f, 2f }, new[] { curve.Keys[1].TangentIn, curve.Keys[1].TangentOut });
 		}
 
 		[Fact]
