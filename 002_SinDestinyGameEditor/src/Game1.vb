@@ -52,7 +52,8 @@ Public Class Game1
 
         graphics.PreferMultiSampling = True
 
-        graphics.GraphicsDevice.SamplerStates(0) = SamplerState.AnisotropicClamp
+        ' The built-in states are shared, so the state changed below is a new one of its own.
+        graphics.GraphicsDevice.SamplerStates(0) = New SamplerState()
         graphics.GraphicsDevice.SamplerStates(0).MipMapLevelOfDetailBias = -1.0F
 
         graphics.GraphicsDevice.SamplerStates(0).Filter = TextureFilter.Anisotropic
@@ -63,11 +64,11 @@ Public Class Game1
         graphics.ApplyChanges()
 
         resolutionIndependence = New ResolutionIndependentRenderer(Me)
-        resolutionIndependence.ScreenWidth = 960
-        resolutionIndependence.ScreenHeight = 540
-        ' Both the virtual and screen sizes are rebuilt from 960x540, replacing the display-mode
-        ' size read in the constructor.
-        resolutionIndependence.InitializeResolutionIndependence(960, 540)
+        resolutionIndependence.ScreenWidth = GraphicsDevice.PresentationParameters.BackBufferWidth
+        resolutionIndependence.ScreenHeight = GraphicsDevice.PresentationParameters.BackBufferHeight
+        ' Both the virtual and screen sizes are rebuilt from the back buffer's size, replacing the
+        ' display-mode size read in the constructor.
+        resolutionIndependence.InitializeResolutionIndependence(GraphicsDevice.PresentationParameters.BackBufferWidth, GraphicsDevice.PresentationParameters.BackBufferHeight)
         resolutionIndependence.BackgroundColor = Color.CornflowerBlue
         resolutionIndependence.Initialize()
 

@@ -40,6 +40,8 @@ Public Class ResolutionIndependentRenderer
 
     Public Sub SetupFullViewport()
         Dim vp As Viewport = _game.GraphicsDevice.Viewport
+        vp.X = 0
+        vp.Y = 0
         vp.Width = ScreenWidth
         vp.Height = ScreenHeight
         _game.GraphicsDevice.Viewport = vp
@@ -65,9 +67,9 @@ Public Class ResolutionIndependentRenderer
 
     Private Sub RecreateScaleMatrix()
         _dirtyMatrix = False
-        ' Both axes use the width ratio, so the scale is uniform and keeps the aspect. For
-        ' example, 960 / 1920 gives 0.5.
-        Matrix.CreateScale(CType(ScreenWidth, Single) / VirtualWidth, CType(ScreenWidth, Single) / VirtualWidth, 1, _scaleMatrix)
+        ' Both axes use the fitted viewport's width ratio, so the scale is uniform and keeps the
+        ' aspect. For example, 960 / 1920 gives 0.5.
+        Matrix.CreateScale(CType(_viewport.Width, Single) / VirtualWidth, CType(_viewport.Width, Single) / VirtualWidth, 1, _scaleMatrix)
     End Sub
 
 

@@ -39,21 +39,36 @@ Public Class EditorTests
             End Sub)
     End Function
 
+    ''' <summary>
+    ''' Reads a pixel of the window's SDL_Surface (64-bit layout: w at 16, pitch at 24, pixels at
+    ''' 32) as RGB, after checking that the surface has the back buffer's width.
+    ''' </summary>
+    Private Shared Function WindowPixel(ByVal game As Game1, ByVal x As Integer, ByVal y As Integer) As Integer
+        Dim surface = SDL2.SDL.SDL_GetWindowSurface(game.Window.Handle)
+        Assert.Equal(game.GraphicsDevice.PresentationParameters.BackBufferWidth, Marshal.ReadInt32(surface, 16))
+        Return Marshal.ReadInt32(Marshal.ReadIntPtr(surface, 32), Marshal.ReadInt32(surface, 24) * y + x * 4) And &HFFFFFF
+    End Function
+
     <Fact>
     Public Sub StartingOpensAtHalfTheDisplayAndDrawsAFrame()
-        Dim game = RunEditor(Sub(editor, frame) If frame = 4 Then editor.Exit())
+        Dim viewportAtStart As Viewport
+        Dim game = RunEditor(
+            Sub(editor, frame)
+                If frame = 0 Then viewportAtStart = Game1.resolutionIndependence.ViewPort
+                If frame = 4 Then editor.Exit()
+            End Sub)
         Dim display = GraphicsAdapter.DefaultAdapter.CurrentDisplayMode
         Dim parameters = game.GraphicsDevice.PresentationParameters
         Assert.Equal(display.Width \ 2, parameters.BackBufferWidth)
         Assert.Equal(display.Height \ 2, parameters.BackBufferHeight)
+        ' Initialize fits the virtual screen into the back buffer, before any resize event.
+        Assert.Equal(parameters.BackBufferWidth, viewportAtStart.Width)
         ' OnResize takes the viewport that ApplyChanges gave the window.
         Assert.Equal(display.Width \ 2, Game1.resolutionIndependence.ScreenWidth)
         Assert.Equal(display.Height \ 2, Game1.resolutionIndependence.ScreenHeight)
-        ' The window's SDL_Surface (64-bit layout): w at 16, pitch at 24, pixels at 32, as XRGB.
-        Dim surface = SDL2.SDL.SDL_GetWindowSurface(game.Window.Handle)
-        Assert.Equal(parameters.BackBufferWidth, Marshal.ReadInt32(surface, 16))
-        Dim centre = Marshal.ReadInt32(surface, 24) * (parameters.BackBufferHeight \ 2) + parameters.BackBufferWidth * 2
-        Assert.Equal(&H6495ED, Marshal.ReadInt32(Marshal.ReadIntPtr(surface, 32), centre) And &HFFFFFF)
+        Assert.Equal(&H6495ED, WindowPixel(game, parameters.BackBufferWidth \ 2, parameters.BackBufferHeight \ 2))
+        ' The shared built-in sampler state is left as it was.
+        Assert.Equal(0F, SamplerState.AnisotropicClamp.MipMapLevelOfDetailBias)
     End Sub
 
     <Fact>
@@ -79,19 +94,22 @@ Public Class EditorTests
     Public Sub AWindowSizeChangeReachesOnResizeAndTheRenderer()
         Dim output As New StringWriter()
         Dim console = System.Console.Out
+        Dim game As Game1
         System.Console.SetOut(output)
         Try
-            RunEditor(
-                Sub(game, frame)
-                    If frame = 2 Then SDL2.SDL.SDL_SetWindowSize(game.Window.Handle, 640, 360)
-                    If frame = 5 Then game.Exit()
+            game = RunEditor(
+                Sub(editor, frame)
+                    If frame = 2 Then SDL2.SDL.SDL_SetWindowSize(editor.Window.Handle, 640, 480)
+                    If frame = 5 Then editor.Exit()
                 End Sub)
         Finally
             System.Console.SetOut(console)
         End Try
-        Assert.Contains("Finestra ridimensionata: 640x360", output.ToString())
+        Assert.Contains("Finestra ridimensionata: 640x480", output.ToString())
         Assert.Equal(640, Game1.resolutionIndependence.ScreenWidth)
-        Assert.Equal(360, Game1.resolutionIndependence.ScreenHeight)
+        Assert.Equal(480, Game1.resolutionIndependence.ScreenHeight)
+        ' The letterbox bar above the 640x360 virtual screen is cleared too.
+        Assert.Equal(&H6495ED, WindowPixel(game, 0, 0))
     End Sub
 
     <Fact>

@@ -2,9 +2,9 @@ Imports Microsoft.Xna.Framework
 Imports SDL2
 
 ''' <summary>
-''' A component that runs a step with the number of each frame, and pushes the mouse events a user
-''' would make. Steps leave a frame between an event and what depends on it: SDL may hand an event
-''' pushed during a frame to the loop only after the next frame.
+''' A component that runs a step with the number of each frame (0 in Game.Initialize), and pushes
+''' the mouse events a user would make. Steps leave a frame between an event and what depends on
+''' it: SDL may hand an event pushed during a frame to the loop only after the next frame.
 ''' </summary>
 Public Class Script
     Inherits GameComponent
@@ -15,6 +15,10 @@ Public Class Script
     Public Sub New(ByVal game As Game, ByVal stepAction As Action(Of Integer))
         MyBase.New(game)
         m_step = stepAction
+    End Sub
+
+    Public Overrides Sub Initialize()
+        m_step(0)
     End Sub
 
     Public Overrides Sub Update(ByVal gameTime As GameTime)
