@@ -12,7 +12,6 @@ Public Class Game1
     Private graphics As GraphicsDeviceManager
     Private spriteBatch As SpriteBatch
     Private renderTarget As RenderTarget2D
-    Private DebugTexture1 As Texture2D ' Texture per salvare l'immagine.
     Dim mouseStateOld As MouseState
     Private spine1 As Skeleton
     Private spine2 As Skeleton
@@ -153,7 +152,6 @@ Public Class Game1
 
         _screenMousePos = New Vector2(Mouse.GetState.X, Mouse.GetState.Y)
         Dim currentMouseState = Mouse.GetState()
-        Dim mousePosition As New Vector2(currentMouseState.X, currentMouseState.Y)
         ' A click counts on the release edge: this frame released, last frame pressed. This only
         ' works because mouseStateOld is stored every frame below.
         If currentMouseState.LeftButton = ButtonState.Released AndAlso mouseStateOld.LeftButton = ButtonState.Pressed Then
@@ -188,12 +186,10 @@ Public Class Game1
             If File.Exists("renderTarget_" & CStr(i) & ".png") Then
                 File.Delete("renderTarget_" & CStr(i) & ".png")
             End If
-            ' A RenderTarget2D is a Texture2D, so the target itself is saved with no copy.
-            DebugTexture1 = renderTarget
             ' The file for index i is overwritten on every export. Its number follows the order of
             ' listSpine.
             Using outputStream As Stream = File.Create("renderTarget_" + CStr(i) + ".png")
-                DebugTexture1.SaveAsPng(outputStream, DebugTexture1.Width, DebugTexture1.Height)
+                renderTarget.SaveAsPng(outputStream, renderTarget.Width, renderTarget.Height)
             End Using
         Next
     End Sub
@@ -274,10 +270,10 @@ Public Class Game1
 
         Dim worldPosition = New Vector3(spine1.X, spine1.Y, 0)
 
-        Dim mouseNear = New Vector3(New Vector2(_screenMousePos.X, _screenMousePos.Y), 0)
+        Dim mouseNear = New Vector3(_screenMousePos, 0)
         ' Depth 0 unprojects onto the near clip plane and depth 1 onto the far one. The segment
         ' between them is the pick ray.
-        Dim mouseFar = New Vector3(New Vector2(_screenMousePos.X, _screenMousePos.Y), 1)
+        Dim mouseFar = New Vector3(_screenMousePos, 1)
         ' Genera un vettore 3D con x = x dello spazio schermo, y = y dello spazio schermo e z = 0;
         Dim nearPoint As Vector3 = graphics.GraphicsDevice.Viewport.Unproject(mouseNear, cameraComponent.ProjectionMatrix, cameraComponent.ViewMatrix, Matrix.Identity)
         ' Genera un vettore 3D con x = x dello spazio schermo, y = y dello spazio schermo e z = 1;
@@ -326,14 +322,13 @@ Public Class Game1
         Dim piano As New Plane(vettoreNormale, 0) ' 0 è y nel caso del piano utile per rimanere allo stesso livello
 
         ' Ora con la distanza del piano, siamo in grado di risolvere per la posizione 3D, dove il raycast della telecamera interseca il livello dell'oggetto.
-        Dim raggioPiano = New Ray(nearPoint, direzione)
-        Dim rayPlaneIntersectionDistance As Single? = raggioPiano.Intersects(piano)
+        Dim rayPlaneIntersectionDistance As Single? = raggio.Intersects(piano)
 
         ' There is no value when the ray is parallel to the plane or points away from it. In that
         ' case the caller's position is returned.
         If rayPlaneIntersectionDistance.HasValue Then
             ' Raggio tocca il piano posteriore nel punto distanza tra la telecamera e il piano
-            Return raggioPiano.Position + (raggioPiano.Direction * rayPlaneIntersectionDistance.Value)
+            Return raggio.Position + (raggio.Direction * rayPlaneIntersectionDistance.Value)
 
         Else
             ' Non ci ha preso ... restituisci semplicemente origine dell'oggetto originale.
