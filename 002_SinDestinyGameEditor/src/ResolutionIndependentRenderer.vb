@@ -79,12 +79,12 @@ Public Class ResolutionIndependentRenderer
         ' screen height instead
         Dim width As Integer = ScreenWidth
         ' The viewport fits the screen width first and keeps the virtual aspect ratio. The height
-        ' is truncated to an integer.
+        ' is rounded to the nearest integer.
         Dim height As Integer = CType((width / targetAspectRatio + 0.5F), Integer)
         height = CType((width / targetAspectRatio), Integer)
 
         ' If the screen is too short, the height is fitted instead. For example, a 1000x500 screen
-        ' gives height 500 and width 888.
+        ' gives height 500 and width 889.
         If height > ScreenHeight Then
             height = ScreenHeight
             width = CType((height * targetAspectRatio + 0.5F), Integer)
